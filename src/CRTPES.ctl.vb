@@ -14,7 +14,7 @@ Partial Public Class CRTPES
     ''' -1 means no database class was set. CR_Carrega then stops with error 1020, and Click
     ''' raises 1005 while nothing has been loaded.
     ''' </summary>
-    Private mDBClasse As Short
+    Private mDBClasse As Short = -1
 
     Dim mCnx As ADODB.Connection
     Dim mTipoDeCarga As crEnumTPESModoCarga
