@@ -18,7 +18,7 @@ Namespace CRSql80
             Dim i As Integer = 0
             CR_MsgErro = ""
             Do While i < pSQL.Length
-                If pSQL.Substring(i).StartsWith("$[") Then
+                If String.CompareOrdinal(pSQL, i, "$[", 0, 2) = 0 Then
                     Dim vFim As Integer = pSQL.IndexOf("]"c, i + 2)
                     If vFim < 0 Then
                         CR_MsgErro = "Literal $[ sem ] na posição " & (i + 1)
