@@ -14,7 +14,7 @@ if [ ! -f "$DATA/PG_VERSION" ]; then
 fi
 run "$BIN/pg_ctl" -D "$DATA" status >/dev/null ||
     run "$BIN/pg_ctl" -D "$DATA" -w -l "$DATA/log" -o "-h 127.0.0.1 -p 55432 -k /tmp" start
-export PGCLIENTENCODING=UTF8 PGOPTIONS="-c client_min_messages=warning"
-psql -h 127.0.0.1 -p 55432 -U postgres -Atc "SELECT 1 FROM pg_database WHERE datname = 'crtpes80'" | grep -q 1 ||
-    createdb -h 127.0.0.1 -p 55432 -U postgres crtpes80
-psql -q -h 127.0.0.1 -p 55432 -U postgres -d crtpes80 -v ON_ERROR_STOP=1 -f src/schema.sql
+export PGHOST=127.0.0.1 PGPORT=55432 PGUSER=postgres PGCLIENTENCODING=UTF8 PGOPTIONS="-c client_min_messages=warning"
+psql -Atc "SELECT 1 FROM pg_database WHERE datname = 'crtpes80'" | grep -q 1 ||
+    createdb crtpes80
+psql -q -d crtpes80 -v ON_ERROR_STOP=1 -f src/schema.sql
