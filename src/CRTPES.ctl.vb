@@ -391,6 +391,8 @@ Partial Public Class CRTPES
                     End If
                     .LeProximo()
                 Loop
+                ' A row that could not be read fails the load at L0.
+                If .Retorno = 2 Then Err.Raise(.CodErro, , .MsgErro)
 
             End If
         End With 'fim do objeto TipoPessoa
@@ -408,7 +410,10 @@ Partial Public Class CRTPES
 L_Exit:
         Exit Sub
 L0:
-        ' Runtime errors are reported with Tipo 0. The checks above use Tipo 1.
+        ' Runtime errors are reported with Tipo 0. The checks above use Tipo 1. The list is
+        ' emptied and mLoading cleared, so later Clicks are handled again.
+        cbTpPessoa.Clear()
+        mLoading = False
         ErroEventDispatcher.Raise(Me, "Erro", Err.Number, Err.Description, "Método Carrega", 0)
     End Sub
 

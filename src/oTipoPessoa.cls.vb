@@ -223,13 +223,13 @@ L_Err:
         ' Concatenating with "" turns a database Null into an empty string.
         mtppCodTipoPessoa = "" & mvarDset.Fields("tppCodTipoPessoa").Value
         mtppDenominacao = "" & mvarDset.Fields("tppDenominacao").Value
-        ' Any value other than 1 counts as False.
-        If mvarDset.Fields("tppTipoFisJur").Value = 1 Then
+        ' Any value other than 1, Null included, counts as False.
+        If Val("" & mvarDset.Fields("tppTipoFisJur").Value) = 1 Then
             mtppPessoaFisica = True
         Else
             mtppPessoaFisica = False
         End If
-        If mvarDset.Fields("tppPesFisCadastro").Value = 1 Then
+        If Val("" & mvarDset.Fields("tppPesFisCadastro").Value) = 1 Then
             mtppCadastroNormal = True
         Else
             mtppCadastroNormal = False
@@ -290,11 +290,11 @@ L_ERR:
     End Function
 
     ''' <summary>
-    ''' Moves to the next row. At the end Retorno becomes 1, and a field error in sMoveDados
-    ''' sets 2; either ends the CR_Carrega loop.
+    ''' Moves to the next row. At the end Retorno becomes 1. An error in moving, or a field
+    ''' error in sMoveDados, sets 2 with CodErro and MsgErro; CR_Carrega then fails the load.
     ''' </summary>
     Public Sub LeProximo()
-        On Error Resume Next
+        On Error GoTo L_Err
         If mvarDset Is Nothing Then
             mvarRetorno = 1
         Else
@@ -305,6 +305,13 @@ L_ERR:
                 sMoveDados()
             End If
         End If
+        Exit Sub
+L_Err:
+        mvarMsgErro = Err.Description
+        mvarCodErro = Err.Number
+        mvarOndeOcorreu = "Método LeProximo"
+        mvarTipoErro = 0
+        mvarRetorno = 2
     End Sub
 
     ''' <summary>

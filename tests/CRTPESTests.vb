@@ -59,11 +59,12 @@ Public Class CRTPESTests
 
     <Fact>
     Public Sub CR_Carrega_ListsPromptTodasAndTheModesRowsInCodeOrder_AndSelectsTheDefault()
+        Executa("INSERT INTO TIPO_PESSOA VALUES ('IJ', 'Ij', 1, NULL, NULL, NULL)")
         Tipos.CR_IncluiMsgSelecao = True
         Tipos.CR_IncluiTODAS = True
         Tipos.CR_CodTpPessoaDefault = "EF "
         Tipos.CR_Carrega()
-        Assert.Equal("<Selecione um Tipo de Pessoa> TODAS AB-Alfa EF-Efe", Linhas())
+        Assert.Equal("<Selecione um Tipo de Pessoa> TODAS AB-Alfa EF-Efe IJ-Ij", Linhas())
         Assert.Equal("EF-Efe", Lista.Text)
         Assert.Equal({True}, Respostas)
         Assert.Equal("EF", Tipos.CR_CodTipoPessoa)
