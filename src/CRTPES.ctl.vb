@@ -135,7 +135,6 @@ Partial Public Class CRTPES
             CR_DBConexao = mCnx
         End Get
         Set(ByVal cnx As ADODB.Connection)
-            mCnx = New ADODB.Connection
             mCnx = cnx
         End Set
     End Property
