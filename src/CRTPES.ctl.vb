@@ -302,7 +302,7 @@ Partial Public Class CRTPES
         ' does not duplicate rows, and a failed load leaves it empty.
         On Error GoTo L0
         Dim vContador As Short
-        Dim vCodTpPes As Short
+        Dim vIndiceDefault As Short
         Dim vTppPermitidas As String
 
         vTppPermitidas = ""
@@ -375,13 +375,13 @@ Partial Public Class CRTPES
                     vContador = vContador + 1
                 End If
                 'carrega a coleção
-                vCodTpPes = 0
+                vIndiceDefault = 0
                 Do While .Retorno = 0
-                    ' vContador counts only rows actually added, so vCodTpPes is the combo
+                    ' vContador counts only rows actually added, so vIndiceDefault is the combo
                     ' index even when the filter skips rows.
                     If Trim(mCodCustomID) <> "CST0007" OrElse InStr(vTppPermitidas, .CodTipoPessoa) <> 0 Then
                         If (Trim(.CodTipoPessoa) = mCodTpPessoaDefault) Then
-                            vCodTpPes = vContador
+                            vIndiceDefault = vContador
                         End If
                         ' The first two characters are read back as the code by
                         ' CR_SetTipoPessoa and Click.
@@ -404,7 +404,7 @@ Partial Public Class CRTPES
         '
         If cbTpPessoa.ListCount > 0 Then
             'selecciona a primeira opção de acordo com a setagem do DEFAULT
-            cbTpPessoa.ListIndex = vCodTpPes
+            cbTpPessoa.ListIndex = vIndiceDefault
         End If
 L_Exit:
         Exit Sub
