@@ -300,7 +300,7 @@ Partial Public Class CRTPES
         ' Order matters. The SQL translator is created before any query, since oTipoPessoa
         ' translates through CREmpLib.oSql. The list is cleared before reading, so a reload
         ' does not duplicate rows, and a failed load leaves it empty.
-        On Error GoTo L0
+        On Error GoTo L_Err
         Dim vContador As Short
         Dim vIndiceDefault As Short
         Dim vTppPermitidas As String
@@ -390,7 +390,7 @@ Partial Public Class CRTPES
                     End If
                     .LeProximo()
                 Loop
-                ' A row that could not be read fails the load at L0.
+                ' A row that could not be read fails the load at L_Err.
                 If .Retorno = 2 Then Err.Raise(.CodErro, , .MsgErro)
 
             End If
@@ -408,7 +408,7 @@ Partial Public Class CRTPES
         End If
 L_Exit:
         Exit Sub
-L0:
+L_Err:
         ' Runtime errors are reported with Tipo 0. The checks above use Tipo 1. The list is
         ' emptied and mLoading cleared, so later Clicks are handled again.
         cbTpPessoa.Clear()
