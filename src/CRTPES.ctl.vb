@@ -318,7 +318,7 @@ Partial Public Class CRTPES
         ' MontaSet filters only for modes 0 to 3, so any other mode, including this fallback,
         ' lists every type.
         If mTipoDeCarga < 0 Or _
-           mTipoDeCarga > 9 Then
+           mTipoDeCarga > crEnumTPESModoCarga.cr9QualquerTipo Then
             mTipoDeCarga = crEnumTPESModoCarga.cr9QualquerTipo
         End If
         CREmpLib.oSql = New CRSql80.CRSql
